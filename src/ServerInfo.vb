@@ -1,0 +1,39 @@
+Module ServerInfo
+    Public currentMap As Map
+    Public chatLog As New ArrayList
+    Public Function getMapArea() As String
+        Dim result As String = ""
+        Dim row As Integer
+        Dim col As Integer
+        ' Both loops are inclusive, so entMap must have mapHeight + 1 rows and mapWidth + 1
+        ' columns.
+        For row = 0 To currentMap.mapHeight
+            For col = 0 To currentMap.mapWidth
+                result = result & currentMap.entMap(row, col).Symbol
+            Next
+            result = result & vbNewLine
+        Next
+        For Each character In currentMap.playerList
+            result.Remove((character.x + (character.y * currentMap.mapWidth)), 1)
+            result.Insert((character.x + (character.y * currentMap.mapWidth)), "X")
+        Next
+        Return result
+    End Function
+    Public Sub playerDisconnection(ByVal p As Player)
+        ' entMap is indexed row (Y) first, then column (X).
+        currentMap.fixSymbol(currentMap.entMap(p.Y, p.X))
+        currentMap.playerList.Remove(p)
+    End Sub
+    Public Function getRecentChat() As String
+        Dim buffer As String = "########CHAT########" & vbNewLine
+        For Each c In chatLog
+            buffer = buffer & CStr(c) & vbNewLine
+        Next
+        ' The log is built before trimming, and at most one entry is dropped per call. For
+        ' example, with 8 entries this returns 8 lines and leaves 7.
+        If chatLog.Count > 6 Then
+            chatLog.RemoveAt(0)
+        End If
+        Return buffer
+    End Function
+End Module
