@@ -23,8 +23,8 @@ Module Assembler
 
         While programRunning 'loops until player gives termination command. On the next loop the while will fail and the program close
 
-            ' A new key is read only when no thread exists or the last one has finished. While a
-            ' thread runs, this loop reads no keys.
+            ' A new key is read only when no thread exists or the last one has finished and did not
+            ' end the program. While a thread runs, this loop reads no keys.
             If IsNothing(currentThread) Then 'check if a thread is active and if the user has made his choice
                 Clear()
                 Title.Draw()
@@ -33,7 +33,7 @@ Module Assembler
                 ' redraws the menu and reads again.
                 currentThread = menu.Choose(Val(Read.KeyChar))
                 If Not IsNothing(currentThread) Then currentThread.Start()
-            ElseIf Not currentThread.IsAlive Then
+            ElseIf Not currentThread.IsAlive AndAlso programRunning Then
                 Clear()
                 Title.Draw()
                 menu.Draw()

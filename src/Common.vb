@@ -14,8 +14,8 @@ Module Common
         Return Console.ReadKey(True)
     End Function
     ''' <summary>
-    ''' This busy loop tests only the whole-second part of the elapsed time. For example, wait(1)
-    ''' returns once 2 whole seconds have passed.
+    ''' This busy loop returns once the given number of seconds has passed. For example, wait(1)
+    ''' returns after one second.
     ''' </summary>
     Public Sub wait(ByVal seconds As Integer)
         Dim startTime As DateTime = Now
@@ -26,7 +26,7 @@ Module Common
         While loopExecute
             currentTime = Now
             difference = currentTime.Subtract(startTime)
-            If difference.Seconds > seconds Then
+            If difference.TotalSeconds >= seconds Then
                 loopExecute = False
             End If
         End While

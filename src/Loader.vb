@@ -26,7 +26,7 @@ Module Loader
     End Function
     Private Function textFile(ByVal Path As String) As Map
         If badPath(Path) Then Return byteToMap(My.Resources._default)
-        If Path.Contains(":") = False Then
+        If System.IO.Path.IsPathRooted(Path) = False Then
             Dim userPath As String = Environment.GetFolderPath(
                 Environment.SpecialFolder.Personal) +
                 "\Custom Sokoban levels\" +
@@ -61,7 +61,7 @@ Module Loader
     End Function
     Private Function sokFile(ByVal Path As String) As Map
         If badPath(Path) Then Return byteToMap(My.Resources._default)
-        If Path.Contains(":") = False Then
+        If System.IO.Path.IsPathRooted(Path) = False Then
             Dim userPath As String = Environment.GetFolderPath(
                 Environment.SpecialFolder.Personal) +
                 "\Custom Sokoban levels\" +
