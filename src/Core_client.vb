@@ -23,7 +23,10 @@ Public Class Core_client : Inherits Gateway
                     ' Bytes the receive does not fill stay zero, and the trim below strips them
                     ' before the text is compared.
                     bytes = New Byte(999) {}
-                    socket.Receive(bytes, bytes.Length, 0)
+                    ' A receive of no bytes means that the host closed the connection.
+                    If socket.Receive(bytes, bytes.Length, 0) = 0 Then
+                        Throw New System.Net.Sockets.SocketException(CInt(System.Net.Sockets.SocketError.Disconnecting))
+                    End If
                     data = System.Text.Encoding.ASCII.GetString(bytes, 0, bytes.Length)
                     data = data.Trim(ChrW(0))
                     textLog = "Connected..." & vbNewLine & data
@@ -181,9 +184,9 @@ Public Class Core_client : Inherits Gateway
         Catch c As Exception
             Console.WriteLine("Exception: " & c.ToString())
             running = False
-            Handle.running = False
+            If Not IsNothing(Handle) Then Handle.running = False
         End Try
 
-        Handle.running = False
+        If Not IsNothing(Handle) Then Handle.running = False
     End Sub
 End Class

@@ -39,13 +39,12 @@ Public Class Core_server : Inherits Gateway
             End If
         End While
         ' The host's client reads one more frame and ends before the handlers stop. Shutdown wakes
-        ' each handler's blocked Receive with no data instead of an exception, and the handler's
-        ' Close then resets the connection, so that joined players see "Host left...".
+        ' each handler's blocked Receive with no data, and the handler's Close then ends the
+        ' connection, so that joined players see "Host left...".
         wait(0.1)
         For Each playerHandler As Handler In handlerList
             playerHandler.running = False
             Try
-                playerHandler.socket.LingerState = New System.Net.Sockets.LingerOption(True, 0)
                 playerHandler.socket.Shutdown(System.Net.Sockets.SocketShutdown.Receive)
             Catch ex As Exception
             End Try

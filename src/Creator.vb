@@ -16,10 +16,11 @@ Public Module Creator
         ' The typed name is used as given, with ".sok" appended. For example, "level1" becomes
         ' ...\Custom Sokoban levels\level1.sok.
         filename = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) & "\Custom Sokoban levels\" & filename & ".sok"
-        ' FileMode.Create overwrites any existing file with the same name.
-        Dim fs As New FileStream(filename, FileMode.Create)
+        Dim fs As FileStream = Nothing
         Dim f As New BinaryFormatter
         Try
+            ' FileMode.Create overwrites any existing file with the same name.
+            fs = New FileStream(filename, FileMode.Create)
             f.Serialize(fs, map)
             Console.WriteLine("Save successful!")
             fs.Flush()
@@ -27,10 +28,12 @@ Public Module Creator
             Console.WriteLine("Error-404: No map to save!")
         Catch e As Runtime.Serialization.SerializationException
             Console.WriteLine("Error-405: Failed to serialize!")
+        Catch ex As Exception
+            ' A name that is not a valid file name, or a folder that cannot be written.
+            Console.WriteLine("Error-400: " + ex.Message)
         Finally
-            ' The stream is closed on success and after either caught error. Other exceptions
-            ' still propagate once it closes.
-            fs.Close()
+            ' The stream is closed on success and after any caught error.
+            If Not IsNothing(fs) Then fs.Close()
         End Try
         Console.ReadKey()
     End Sub

@@ -54,6 +54,8 @@ Module Loader
             Return New Map(mapString, mapWidth, mapString.Length / mapWidth)
         Catch ex As Exception
             Console.WriteLine("Failed to open file")
+        Finally
+            If Not IsNothing(reader) Then reader.Close()
         End Try
         Console.ReadKey()
         Return Nothing
@@ -78,6 +80,7 @@ Module Loader
             userFile = New System.IO.FileStream(Path, IO.FileMode.Open)
             userFile.Position = 0
             Dim formatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+            formatter.Binder = New MapBinder
             loadedMap = formatter.Deserialize(userFile)
         Catch ex As ArgumentNullException
             Console.WriteLine("File does not exist")
@@ -171,9 +174,19 @@ Module Loader
         Catch ex As Exception
             Console.WriteLine("Failed to load scores, using a new file.")
             wait(1.1)
-            userFile.Close()
+            If Not IsNothing(userFile) Then userFile.Close()
             Return New Scores
         End Try
 
     End Function
+    ''' <summary>
+    ''' Lets a .sok file hold only this program's types and the ArrayList of a map's players.
+    ''' </summary>
+    Private Class MapBinder : Inherits System.Runtime.Serialization.SerializationBinder
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            If assemblyName.Split(","c)(0) = GetType(Map).Assembly.GetName().Name Then Return GetType(Map).Assembly.GetType(typeName)
+            If typeName = GetType(ArrayList).FullName Then Return GetType(ArrayList)
+            Throw New System.Runtime.Serialization.SerializationException("Type not allowed in a level: " + typeName)
+        End Function
+    End Class
 End Module

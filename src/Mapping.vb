@@ -81,7 +81,7 @@ Public Class Map
         End If
     End Sub
     Public Sub Move(ByRef player As Player, ByVal x As Integer, ByVal y As Integer)
-        SyncLock New Object
+        SyncLock Me
             If playerList.Contains(player) = False Then
                 playerList.Add(player)
             End If
@@ -204,7 +204,7 @@ Public Class Map
         Console.SetCursorPosition(0, mapHeight + 2)
     End Sub
     Public Function EvaluateObj() As Boolean
-        SyncLock New Object
+        SyncLock Me
             Dim result As Boolean = True
             For y As Integer = 0 To mapHeight
 
@@ -219,16 +219,18 @@ Public Class Map
         End SyncLock
     End Function
     Public Sub Reload()
-        For i As Integer = 0 To worldmap.GetLength(0) - 1
-            For l As Integer = 0 To worldmap.GetLength(1) - 1
-                entMap(i, l) = mapToObject(worldmap(i, l))
+        SyncLock Me
+            For i As Integer = 0 To worldmap.GetLength(0) - 1
+                For l As Integer = 0 To worldmap.GetLength(1) - 1
+                    entMap(i, l) = mapToObject(worldmap(i, l))
+                Next
             Next
-        Next
-        For Each p As Player In playerList
-            p.X = startX
-            p.Y = startY
-        Next
-        entMap(startY, startX).Symbol = "X"c
+            For Each p As Player In playerList
+                p.X = startX
+                p.Y = startY
+            Next
+            entMap(startY, startX).Symbol = "X"c
+        End SyncLock
     End Sub
     Public Sub alterMapData(ByVal ent As Entity, ByVal x As Integer, ByVal y As Integer)
         entMap(y, x) = ent

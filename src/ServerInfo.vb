@@ -13,10 +13,13 @@ Module ServerInfo
             Next
             result = result & vbNewLine
         Next
-        For Each character In currentMap.playerList
-            result.Remove((character.x + (character.y * currentMap.mapWidth)), 1)
-            result.Insert((character.x + (character.y * currentMap.mapWidth)), "X")
-        Next
+        ' Held against a player's move, which can add to the list while it is read.
+        SyncLock currentMap
+            For Each character In currentMap.playerList
+                result = result.Remove((character.x + (character.y * (currentMap.mapWidth + 1 + vbNewLine.Length))), 1)
+                result = result.Insert((character.x + (character.y * (currentMap.mapWidth + 1 + vbNewLine.Length))), "X")
+            Next
+        End SyncLock
         Return result
     End Function
     Public Sub playerDisconnection(ByVal p As Player)

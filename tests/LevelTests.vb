@@ -53,6 +53,13 @@ Public Class LevelTests
 
         Assert.Equal("Default level", CallLoader("sokFile", "").Name)
         Assert.Contains("File does not exist", RunConsole("", Sub() Assert.Null(CallLoader("sokFile", "missing"))))
+
+        ' A name that cannot be a file name is refused, and the editor stays open.
+        Assert.Contains("Error-400", RunConsole("missing/edited" & vbNewLine, Sub() Creator.createSokFile(edited)))
+        ' A level from elsewhere may hold no types other than a map's.
+        edited.playerList.Add(New Version(1, 0))
+        RunConsole("foreign" & vbNewLine, Sub() Creator.createSokFile(edited))
+        Assert.Contains("Failed to serialize", RunConsole("", Sub() Assert.Null(CallLoader("sokFile", "foreign"))))
     End Sub
 
     <Fact>

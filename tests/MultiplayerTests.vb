@@ -35,10 +35,62 @@ Public Class MultiplayerTests
     End Sub
 
     <Fact>
-    Public Sub JoiningWithNoServerShowsTheError()
+    Public Sub PlayersMovingAtOnceKeepTheSharedMapWhole()
+        ' Two players push one box at the same moment, many times over, and it must stay one box.
+        ' One stands left of the box and pushes right, the other above it and pushes down.
+        Dim level As Map = Nothing
+        Dim gate As New Threading.Barrier(3)
+        For Each push As Integer() In {New Integer() {0, 1, 1, 0}, New Integer() {1, 0, 0, 1}}
+            Dim pusher As New Threading.Thread(Sub()
+                                                   For round As Integer = 1 To 10000
+                                                       Dim walker As New Player With {.X = push(0), .Y = push(1)}
+                                                       gate.SignalAndWait()
+                                                       level.Move(walker, push(2), push(3))
+                                                       gate.SignalAndWait()
+                                                   Next
+                                               End Sub)
+            pusher.Start()
+        Next
+        Dim duplicated As Integer = 0
+        For round As Integer = 1 To 10000
+            level = New Map("....$....", 3, 3)
+            gate.SignalAndWait()
+            gate.SignalAndWait()
+            If level.entMap.Cast(Of Entity)().Count(Function(e) TypeOf e Is Box) > 1 Then duplicated += 1
+        Next
+        Assert.Equal(0, duplicated)
+
+        ' A player whose cell another player walked out of is still drawn in the frame.
+        currentMap = New Map("......", 3, 2)
+        Play(currentMap, "s")
+        Play(currentMap, "sd")
+        Assert.Equal("..." & vbNewLine & "XX." & vbNewLine, getMapArea())
+    End Sub
+
+    <Fact>
+    Public Sub ClientsShowAMissingServerOrAHostThatLeft()
         Dim client As New Core_client
         Assert.Contains("SocketException", RunConsole(vbNewLine, AddressOf client.startPoint))
         Assert.False(client.running)
+        Dim hostsClient As New Core_client
+        Assert.Contains("SocketException", RunConsole("", AddressOf hostsClient.serverStartPoint))
+
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Dim joining As New Net.Sockets.TcpClient
+        joining.Connect(Net.IPAddress.Loopback, CType(listener.LocalEndpoint, Net.IPEndPoint).Port)
+        listener.AcceptTcpClient().Close()
+        listener.Stop()
+        Dim frames As New Core_client.clientHandler With {.socket = joining.Client}
+        Dim reader As New Threading.Thread(AddressOf frames.InputThread)
+        Dim ended As Boolean
+        Dim shown As String = RunConsole("", Sub()
+                                                 reader.Start(Nothing)
+                                                 ended = reader.Join(5000)
+                                             End Sub)
+        frames.running = False
+        Assert.True(ended)
+        Assert.Contains("Host left...", shown)
     End Sub
 
     Private Sub Send(ByVal stream As Net.Sockets.NetworkStream, ByVal message As String)

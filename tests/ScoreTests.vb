@@ -27,6 +27,9 @@ Public Class ScoreTests
         Dim loaded As Scores = Nothing
         Assert.Contains("Failed to load scores", RunConsole("", Sub() loaded = Loader.loadHighScore()))
         Assert.Empty(loaded.Names)
+        Using locked As New IO.FileStream(userData, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.None)
+            Assert.Contains("Failed to load scores", RunConsole("", Sub() loaded = Loader.loadHighScore()))
+        End Using
     End Sub
 
     <Fact>
