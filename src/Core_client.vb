@@ -9,7 +9,7 @@ Public Class Core_client : Inherits Gateway
         Public Sub New()
             running = True
         End Sub
-        Private HTP As String = "Use WASD to move, r to reload and ESC to exit."
+        Private howToPlay As String = "Use WASD to move, r to reload and ESC to exit."
         Private backBufferMap As String = ""
         Public socket As System.Net.Sockets.Socket
         Public Sub InputThread(ByVal sock As System.Net.Sockets.Socket)
@@ -38,7 +38,7 @@ Public Class Core_client : Inherits Gateway
                     Else
                         Console.Clear()
                         Console.WriteLine(textLog)
-                        Console.WriteLine(HTP)
+                        Console.WriteLine(howToPlay)
                         backBufferMap = textLog
                     End If
                 Catch c As System.Net.Sockets.SocketException
@@ -51,7 +51,7 @@ Public Class Core_client : Inherits Gateway
         End Sub
     End Class
     Dim Handle As clientHandler
-    Public readStream As System.IO.Stream
+    Public serverStream As System.IO.Stream
     Dim Chatting As Boolean = False
     Public running As Boolean = True
     Public Overrides Sub startPoint()
@@ -72,7 +72,7 @@ Public Class Core_client : Inherits Gateway
                 tcpClient = New System.Net.Sockets.TcpClient(LAddr, 8585)
             End If
             'Connect to server
-            readStream = tcpClient.GetStream()
+            serverStream = tcpClient.GetStream()
             tcpClient.SendBufferSize = 256
             Handle = New clientHandler
             Handle.socket = tcpClient.Client
@@ -85,8 +85,8 @@ Public Class Core_client : Inherits Gateway
                 ' very first pass sends the default key, ChrW(0).
                 If Not Chatting Then
                     Dim sendBytes = Text.Encoding.ASCII.GetBytes(KeyPressed.KeyChar)
-                    readStream.Write(sendBytes, 0, sendBytes.Length)
-                    readStream.Flush()
+                    serverStream.Write(sendBytes, 0, sendBytes.Length)
+                    serverStream.Flush()
                 End If
                 KeyPressed = Console.ReadKey(True)
                 If Chatting Then
@@ -102,8 +102,8 @@ Public Class Core_client : Inherits Gateway
                         Dim bufferText As String = Username & ": " & chatBuffer
                         chatBuffer = Username & ": " & chatBuffer
                         Dim sendBytes = Text.Encoding.ASCII.GetBytes(bufferText)
-                        readStream.Write(sendBytes, 0, sendBytes.Length)
-                        readStream.Flush()
+                        serverStream.Write(sendBytes, 0, sendBytes.Length)
+                        serverStream.Flush()
                         Chatting = False
                         chatBuffer = ""
                     Else
@@ -142,7 +142,7 @@ Public Class Core_client : Inherits Gateway
             running = True
             Dim tcpClient As New System.Net.Sockets.TcpClient("localhost", 8585)
             'Connect to server
-            readStream = tcpClient.GetStream()
+            serverStream = tcpClient.GetStream()
             tcpClient.SendBufferSize = 512
             Handle = New clientHandler
             Handle.socket = tcpClient.Client
@@ -152,8 +152,8 @@ Public Class Core_client : Inherits Gateway
             While (running And Handle.running)
                 If Not Chatting Then
                     Dim sendBytes = Text.Encoding.ASCII.GetBytes(KeyPressed.KeyChar)
-                    readStream.Write(sendBytes, 0, sendBytes.Length)
-                    readStream.Flush()
+                    serverStream.Write(sendBytes, 0, sendBytes.Length)
+                    serverStream.Flush()
                 End If
                 KeyPressed = Console.ReadKey(True)
                 If Chatting Then
@@ -172,8 +172,8 @@ Public Class Core_client : Inherits Gateway
                         Dim bufferText As String = Username & ": " & chatBuffer
                         chatBuffer = Username & ": " & chatBuffer
                         Dim sendBytes = Text.Encoding.ASCII.GetBytes(bufferText)
-                        readStream.Write(sendBytes, 0, sendBytes.Length)
-                        readStream.Flush()
+                        serverStream.Write(sendBytes, 0, sendBytes.Length)
+                        serverStream.Flush()
                         Chatting = False
                         chatBuffer = ""
                     Else
