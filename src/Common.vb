@@ -57,8 +57,7 @@ Module Common
     ''' </summary>
     Public Sub typewriteToConsole(ByVal text As String)
         Clear()
-        Dim charArray() As Char = text.ToCharArray
-        For Each c In charArray
+        For Each c In text
             Console.Write(c)
             wait(0.01)
         Next

@@ -16,7 +16,6 @@ Public Class Core_client : Inherits Gateway
             running = True
             Console.WriteLine("Input ready...")
             Dim bytes() As Byte
-            bytes = New Byte(450) {}
             Dim data As String = ""
             While (running)
                 Try
@@ -25,7 +24,7 @@ Public Class Core_client : Inherits Gateway
                     bytes = New Byte(999) {}
                     ' A receive of no bytes means that the host closed the connection.
                     If socket.Receive(bytes, bytes.Length, 0) = 0 Then
-                        Throw New System.Net.Sockets.SocketException(CInt(System.Net.Sockets.SocketError.Disconnecting))
+                        Throw New System.Net.Sockets.SocketException(System.Net.Sockets.SocketError.Disconnecting)
                     End If
                     data = System.Text.Encoding.ASCII.GetString(bytes, 0, bytes.Length)
                     data = data.Trim(ChrW(0))
@@ -57,12 +56,11 @@ Public Class Core_client : Inherits Gateway
     Public Overrides Sub startPoint()
         Try
             Dim KeyPressed As ConsoleKeyInfo
-            Dim inputThreadID As String = "a"
             Dim chatBuffer As String = ""
             running = True
             Console.WriteLine("Enter IP or leave blank for local...")
             Dim LAddr = Console.ReadLine
-            Dim tcpClient As New System.Net.Sockets.TcpClient
+            Dim tcpClient As System.Net.Sockets.TcpClient
             ' An empty line, or a single space, connects to this machine on the same port as a
             ' typed address.
             If (LAddr = Nothing) Or (LAddr = "") Or (LAddr = " ") Then
@@ -100,7 +98,6 @@ Public Class Core_client : Inherits Gateway
                     If Chatting Then
                         'send
                         Dim bufferText As String = Username & ": " & chatBuffer
-                        chatBuffer = Username & ": " & chatBuffer
                         Dim sendBytes = Text.Encoding.ASCII.GetBytes(bufferText)
                         serverStream.Write(sendBytes, 0, sendBytes.Length)
                         serverStream.Flush()
@@ -136,7 +133,6 @@ Public Class Core_client : Inherits Gateway
     ''' </summary>
     Public Sub serverStartPoint()
         Dim KeyPressed As ConsoleKeyInfo
-        Dim inputThreadID As String = "a"
         Dim chatBuffer As String = ""
         Try
             running = True
@@ -170,7 +166,6 @@ Public Class Core_client : Inherits Gateway
                     If Chatting Then
                         'send
                         Dim bufferText As String = Username & ": " & chatBuffer
-                        chatBuffer = Username & ": " & chatBuffer
                         Dim sendBytes = Text.Encoding.ASCII.GetBytes(bufferText)
                         serverStream.Write(sendBytes, 0, sendBytes.Length)
                         serverStream.Flush()

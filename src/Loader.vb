@@ -38,7 +38,6 @@ Module Loader
         End If
 
         Dim reader As System.IO.StreamReader = Nothing
-        Dim fileMap As Map = Nothing
 
         Console.WriteLine(Path)
 
@@ -148,9 +147,7 @@ Module Loader
 
         ms.Write(array, 0, array.Length)
         ms.Seek(0, System.IO.SeekOrigin.Begin)
-        Dim reform As Map = formatter.Deserialize(ms)
-
-        Return reform
+        Return formatter.Deserialize(ms)
     End Function
     Public Function loadHighScore()
         If My.Computer.FileSystem.FileExists(Environment.GetFolderPath(

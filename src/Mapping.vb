@@ -186,7 +186,7 @@ Public Class Map
                     output += " |"
                 Else
                     Try
-                        output += " " + CStr(entMap(y, x).Symbol)
+                        output += " " + entMap(y, x).Symbol
                     Catch ex As Exception
                         output += " ."
                     End Try

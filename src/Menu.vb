@@ -6,8 +6,7 @@ Public MustInherit Class Menu
     End Sub
     Public Function Choose(ByVal key As Integer) As Threading.Thread
         Try
-            Dim gateway As New Threading.Thread(AddressOf Choices(key).startPoint)
-            Return gateway
+            Return New Threading.Thread(AddressOf Choices(key).startPoint)
         Catch ex As Exception
             Return Nothing
         End Try

@@ -16,7 +16,7 @@ Public Class Scores
         Clear()
         For i As Integer = 0 To Names.Count - 1
             Console.WriteLine(CStr(i + 1) + ". " + Names(i))
-            Console.WriteLine("Score: " & CStr(scores(i)))
+            Console.WriteLine("Score: " & scores(i))
         Next
         Console.ReadKey()
     End Sub
@@ -42,7 +42,7 @@ Public Class Scores
     Public Sub printMe()
         Clear()
         Console.WriteLine(Username)
-        Console.WriteLine("Score: " & CStr(scores(Names.IndexOf(Username))))
+        Console.WriteLine("Score: " & scores(Names.IndexOf(Username)))
         Console.ReadKey()
     End Sub
     Public Sub addScore(ByVal points As Integer)

@@ -30,7 +30,7 @@ Module ServerInfo
     Public Function getRecentChat() As String
         Dim buffer As String = "########CHAT########" & vbNewLine
         For Each c In chatLog
-            buffer = buffer & CStr(c) & vbNewLine
+            buffer = buffer & c & vbNewLine
         Next
         ' The log is built before trimming, and at most one entry is dropped per call. For
         ' example, with 8 entries this returns 8 lines and leaves 7.
