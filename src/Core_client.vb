@@ -33,8 +33,7 @@ Public Class Core_client : Inherits Gateway
                     ' does not clear and repaint the screen.
                     Console.SetCursorPosition(0, 0)
                     Console.WriteLine(vbNewLine)
-                    If backBufferMap.Equals(textLog) Then
-                    Else
+                    If Not backBufferMap.Equals(textLog) Then
                         Console.Clear()
                         Console.WriteLine(textLog)
                         Console.WriteLine(howToPlay)

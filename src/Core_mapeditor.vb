@@ -24,11 +24,8 @@ Public Class Core_mapeditor
                     editorLoop()
                 Case "2"
                     editMap = Load()
-                    If IsNothing(editMap) Then
-
-                    Else
+                    If Not IsNothing(editMap) Then
                         editorLoop()
-
                     End If
                 Case "3"
                     Running = False
